@@ -173,6 +173,45 @@ Namespace EstadosClases
             Imagenfondoinf = New Bitmap(IdStream)
         End Sub
 
+        ''' <summary>
+        ''' The state whose circle holds the point, or Nothing.
+        ''' </summary>
+        Friend Function StateAtPoint(ByVal x As Single, ByVal y As Single) As cEstado
+            For Each estado As cEstado In Estados
+                If estado.Circulo.EsPuntoInterior(x, y) Then
+                    Return estado
+                End If
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' Puts the state under the point, else the transition whose arc holds it, in tracking and
+        ''' tells whether one was found. A press on the origin of a pending new transition starts its
+        ''' drag instead and leaves no state in tracking, so MouseMove draws the preview.
+        ''' </summary>
+        Friend Function TryToSelect(ByVal x As Single, ByVal y As Single, ByVal botonDerecho As Boolean) As Boolean
+            EstadoEnTracking = Nothing
+            TransicionEnTracking = Nothing
+            Me.BotonDerecho = botonDerecho
+            Dim estado As cEstado = StateAtPoint(x, y)
+            If NuevaTransicion AndAlso Not NuevaTransicionEnTracking AndAlso estado IsNot Nothing AndAlso estado Is NuevaTransicíonEstadoOrigen Then
+                NuevaTransicionEnTracking = True
+                Return True
+            End If
+            If estado IsNot Nothing Then
+                EstadoEnTracking = estado
+                Return True
+            End If
+            For Each trans As cTransicion In Transiciones
+                If trans.Arco.EsPuntoInterior(x, y) Then
+                    TransicionEnTracking = trans
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
+
         Friend Sub ReordenarEstados()
             Dim i, j As Integer
             Dim estadosordenados As New Collection

@@ -187,7 +187,7 @@ Namespace EstadosClases
         Private Function IntersectaríaConCentro(ByVal x As Integer, ByVal y As Integer) As Boolean
             Dim intersecta As Boolean = False
             Dim c As cEstado
-            For Each c In MiCiclo.Estados()
+            For Each c In MiCiclo.Estados
                 If c.Circulo.Centro.DistanciaA(x, y) < c.Circulo.radio + Circulo.radio And Not c Is Me Then
                     intersecta = True
                 End If
