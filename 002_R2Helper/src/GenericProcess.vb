@@ -92,7 +92,7 @@ Friend Class GenericProcess : Inherits Process
     Public Overrides Sub Activate()
         Try
             ' Tries a same-named process holding the file first, then the process started here,
-            ' and finally reopens the file through the shell.
+            ' and finally reopens the file in its editor.
             Dim p = FindEditingProcess()
             If p IsNot Nothing Then
                 RestoreWindow(p.MainWindowHandle)
@@ -100,7 +100,7 @@ Friend Class GenericProcess : Inherits Process
             ElseIf ExistsPID(_winProc.Id) Then
                 RestoreWindow(_winProc.MainWindowHandle)
             Else
-                Shell(EditingFile)
+                System.Diagnostics.Process.Start(_execPath, _arguments)
             End If
         Catch ex As Exception
         End Try
