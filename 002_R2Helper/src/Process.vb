@@ -59,8 +59,9 @@ Friend MustInherit Class Process
             If editors IsNot Nothing Then
                 For Each name In editors.GetSubKeyNames()
                     Using editor = editors.OpenSubKey(name)
-                        If String.Equals(Path.GetFileName(CStr(editor.GetValue("Exec", ""))), exec, StringComparison.OrdinalIgnoreCase) Then
-                            possibleEditors.Add(New EditorApp With {.Exec = CStr(editor.GetValue("Exec", "")),
+                        Dim editorExec = CStr(editor.GetValue("Exec", ""))
+                        If String.Equals(Path.GetFileName(editorExec), exec, StringComparison.OrdinalIgnoreCase) Then
+                            possibleEditors.Add(New EditorApp With {.Exec = editorExec,
                                                                     .FriendlyName = CStr(editor.GetValue("FriendlyName", "")),
                                                                     .CompanyName = CStr(editor.GetValue("CompanyName", "")),
                                                                     .AppLock = CInt(Val(editor.GetValue("AppLock", 0))) = 1})
