@@ -1028,6 +1028,8 @@ Partial Public Class Estados
                         SaveImageGIF(miDialogo.FileName)
                     Case ".PNG"
                         SaveImagePNG(miDialogo.FileName)
+                    Case ".BMP"
+                        SaveImageBMP(miDialogo.FileName)
                     Case Else
                         SaveImageBMP(miDialogo.FileName & ".bmp")
                 End Select

@@ -34,8 +34,8 @@ Friend Class Localization
 
     Private Function FindString(ByVal Id As String) As String
         Try
-            If Not _loaded Then
-                SyncLock _getString
+            SyncLock _getString
+                If Not _loaded Then
                     'Create empty XML Document
                     Dim doc As New XmlDocument()
                     ' Without a resolver, no external DTDs or entities are fetched while
@@ -86,8 +86,8 @@ Friend Class Localization
                         'Mark localization as completed
                         _loaded = True
                     End Using
-                End SyncLock
-            End If
+                End If
+            End SyncLock
             ' An unknown Id throws KeyNotFoundException.
             Return _strings(Id)
         Catch ex As Exception

@@ -269,7 +269,7 @@ Friend Class TransitionAutoexec
             CMB_DiaDelMes.SelectedItem = CMB_DiaDelMes.Items(CInt(Val(transition.AutoExecParam2) - 1))
             LBL_delmes.Visible = True
           Case Else
-            CMB_TipoPeriodo.SelectedItem = Nothing
+            CMB_DiaSemana.SelectedItem = Nothing
         End Select
       Case "alllegar"
         Me.CMB_AlLlegar.SelectedItem = Me.CMB_AlLlegar.Items(CInt(transition.AutoExecParam1))

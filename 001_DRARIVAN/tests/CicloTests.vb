@@ -13,6 +13,16 @@ Public Class CicloTests
     End Sub
 
     <Fact>
+    Public Sub PoligonoEsPuntoInteriorClosesTheLastEdge()
+        Dim triangle As New PlaneAlgebra.cPoligono(New PlaneAlgebra.cPlano)
+        triangle.Add(100, 0)
+        triangle.Add(0, 50)
+        triangle.Add(100, 100)
+        Assert.True(triangle.EsPuntoInterior(80, 50))
+        Assert.False(triangle.EsPuntoInterior(10, 10))
+    End Sub
+
+    <Fact>
     Public Sub TryToSelectTakesTheStateElseTheTransitionAndKeepsTheButton()
         Dim c = Ciclo(NewEstados())
         Assert.True(c.TryToSelect(400, 100, True))

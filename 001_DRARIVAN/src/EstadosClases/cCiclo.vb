@@ -366,6 +366,7 @@ Namespace EstadosClases
                     End If
                     Me.Plano.Tapiz.DrawString(txtnumero, fntbig, brocha, estado.X + 25, estado.Y + 25)
                 Next
+                fntbig.Dispose()
                 txttmp = _localization.GetString("IDS_NEW_ORDER") '"Establecer orden"
                 txtanchura = Me.Plano.Tapiz.MeasureString(txttmp, fnt).Width
                 brocha.Color = Color.Red
@@ -403,8 +404,8 @@ Namespace EstadosClases
             Dim x As Integer
             Dim y As Integer
 
-            ' Any error jumps to the cleanup label with no report. A document that fails part way
-            ' can leave the cycle partly loaded and not redrawn.
+            ' Any error jumps to the cleanup label, which passes it on to the caller. A document
+            ' that fails part way leaves the cycle partly loaded and not redrawn.
             On Error GoTo Error_Los_parienes
 
             ' Stored before parsing, so DiscardChanges replays this exact string even if this load
@@ -551,9 +552,9 @@ Namespace EstadosClases
                 textoejecucion = Nothing
             Next
 
-            ' Looked up last, after all states exist. Dibujar runs only if the whole load got this
-            ' far.
-            EstadoActual = Estados.Item(cycle.Attributes("state").Value)
+            ' Looked up last, after all states exist; a new cycle has none. Dibujar runs only if
+            ' the whole load got this far.
+            If cycle.Attributes("state").Value <> "" Then EstadoActual = Estados.Item(cycle.Attributes("state").Value)
             Dibujar()
 
 Error_Los_parienes:
@@ -565,6 +566,7 @@ Error_Los_parienes:
             transxml = Nothing
             transicionxml = Nothing
             cycle = Nothing
+            If Err.Number <> 0 Then Throw Err.GetException()
         End Sub
 
 

@@ -161,7 +161,7 @@ Namespace EstadosClases
         Friend Function SetPos(ByVal x As Single, ByVal y As Single, Optional ByRef forzar As Boolean = False) As Boolean
             Dim ok As Boolean
             If forzar Or Not IntersectaríaConCentro(x, y) Then
-                If Not m_Circulo.X = x And Not Circulo.Y = y Then
+                If Not m_Circulo.X = x Or Not Circulo.Y = y Then
                     Modificado = True
                 End If
                 m_Circulo.X = x

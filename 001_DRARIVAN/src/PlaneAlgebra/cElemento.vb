@@ -808,6 +808,8 @@ L0:
             Me.rectangulo.Y = CSng(ytexto - tamanio.Height / 2)
             Me.rectangulo.Width = tamanio.Width
             Me.rectangulo.Height = tamanio.Height
+            flag.Dispose()
+            formato.Dispose()
         End Sub
     End Class
 
@@ -894,6 +896,7 @@ L0:
             End If
             lapiz1.Dispose()
             pincel2.Dispose()
+            flag.Dispose()
             formato.Dispose()
         End Sub
 

@@ -30,9 +30,9 @@ Namespace PlaneAlgebra
 
         End Sub
         ''' <summary>
-        ''' For an empty polygon Puntos(0) is the (0,0) slot and the loop from 1 to -1 never runs,
+        ''' For an empty polygon Puntos(0) is the (0,0) slot and the loop from 1 to 0 never runs,
         ''' so the result is False. Edges join consecutive stored vertices from Puntos(0) to
-        ''' Puntos(m_items).
+        ''' Puntos(m_items), and the last one closes back to Puntos(0).
         ''' </summary>
         Friend Overrides Function EsPuntoInterior(ByVal x As Integer, ByVal y As Integer) As Boolean
             Dim numeroperfil, p1x, p1y, p2x, p2y As Integer
@@ -44,11 +44,11 @@ Namespace PlaneAlgebra
 
             ' An edge counts only when it goes from y <= 0 to y > 0 or back. This half-open rule
             ' keeps a vertex lying on the ray from being counted by both edges that meet there.
-            For variable1 = 1 To Me.m_items
+            For variable1 = 1 To Me.m_items + 1
 
                 'las coordenadas relativas a (X,Y) del vertice actual son (p2x,p2y)
-                p2x = Me.Puntos(variable1).X - x
-                p2y = Me.Puntos(variable1).Y - y
+                p2x = Me.Puntos(variable1 Mod (Me.m_items + 1)).X - x
+                p2y = Me.Puntos(variable1 Mod (Me.m_items + 1)).Y - y
                 'La arista actual va desde el punto anterior p1x,p1y al actual p2x,p2y
 
                 'Comprobamos si la recta HORIZONTAL que pasa por X,Y interseca
