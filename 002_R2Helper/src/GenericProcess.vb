@@ -103,6 +103,7 @@ Friend Class GenericProcess : Inherits Process
                 System.Diagnostics.Process.Start(_execPath, _arguments)
             End If
         Catch ex As Exception
+            Service.WriteToFile("ERROR: " & _execPath & " " & _arguments, ex.ToString(), Service.DebugLogLevel.Simple)
         End Try
     End Sub
 
@@ -122,6 +123,7 @@ Friend Class GenericProcess : Inherits Process
                 If IsFileOpen(p.Id, shortName) Then
                     Return p
                 End If
+                p.Dispose()
             Next
         Catch ex As Exception
         End Try
@@ -132,6 +134,9 @@ Friend Class GenericProcess : Inherits Process
     Private Function HasEditorAlreadyOpen() As Boolean
         Try
             Dim processes = System.Diagnostics.Process.GetProcessesByName(Path.GetFileNameWithoutExtension(_execPath))
+            For Each p In processes
+                p.Dispose()
+            Next
             ' Any running process with this executable name counts, not only one editing this
             ' file.
             Return processes.Count() > 0
