@@ -381,7 +381,7 @@ Partial Public Class Estados
             ElseIf _miCiclo.NuevaTransicion And _miCiclo.NuevaTransicionEnTracking And e.Button = Windows.Forms.MouseButtons.Left Then
                 ' Within 75 px of the origin centre the preview arc and _puntero are left as they
                 ' were. MouseUp then resolves the target at that last accepted point.
-                If _miCiclo.NuevaTransicíonEstadoOrigen.Circulo.Centro.DistanciaA(CType(e.X, Single), CType(e.Y, Single)) < 75 Then Exit Sub
+                If _miCiclo.NuevaTransicionEstadoOrigen.Circulo.Centro.DistanciaA(CType(e.X, Single), CType(e.Y, Single)) < 75 Then Exit Sub
                 ' The preview end is clamped to 1..Width and 1..Height.
                 If e.X > Width Then mX = Width
                 If e.X < 1 Then mX = 1
@@ -390,14 +390,14 @@ Partial Public Class Estados
 
                 _puntero.X = mX
                 _puntero.Y = mY
-                _miCiclo.NuevaTransicíonEstadoOrigen.Circulo.ArcoA(_puntero, True, True, _miCiclo.NuevaTransicíonArco)
+                _miCiclo.NuevaTransicionEstadoOrigen.Circulo.ArcoA(_puntero, True, True, _miCiclo.NuevaTransicionArco)
 
                 ' Red with thickness 2 marks the preview. MouseUp puts the thickness back to 1
                 ' once the button is released.
-                _miCiclo.NuevaTransicíonArco.ColorContorno = Color.Red
-                _miCiclo.NuevaTransicíonArco.ColorRelleno = Color.Red
-                _miCiclo.NuevaTransicíonArco.ColorTexto = Color.Red
-                _miCiclo.NuevaTransicíonArco.GrosorContorno = 2
+                _miCiclo.NuevaTransicionArco.ColorContorno = Color.Red
+                _miCiclo.NuevaTransicionArco.ColorRelleno = Color.Red
+                _miCiclo.NuevaTransicionArco.ColorTexto = Color.Red
+                _miCiclo.NuevaTransicionArco.GrosorContorno = 2
                 Pinta()
             End If
         End If
@@ -451,11 +451,11 @@ Partial Public Class Estados
                     If _miCiclo.EstadoEnTracking IsNot Nothing Then
 
                         'Compruebo si el final es el mismo que el inicial
-                        If _miCiclo.EstadoEnTracking Is _miCiclo.NuevaTransicíonEstadoOrigen Then
+                        If _miCiclo.EstadoEnTracking Is _miCiclo.NuevaTransicionEstadoOrigen Then
                             'Se cancela la transición y se quita el tracking
                             MsgBox(_localization.GetString("IDS_ERROR_MISMOESTADO"), MsgBoxStyle.Critical, _localization.GetString("IDS_ERROR_TRAN"))
                             _miCiclo.NuevaTransicionEnTracking = False
-                            _miCiclo.NuevaTransicíonEstadoOrigen = Nothing
+                            _miCiclo.NuevaTransicionEstadoOrigen = Nothing
                             _miCiclo.NuevaTransicion = False
                             _miCiclo.EstadoEnTracking = Nothing
                         Else
@@ -466,21 +466,21 @@ Partial Public Class Estados
                             ' incoming list is checked, so the opposite direction is still
                             ' allowed.
                             For Each o In _miCiclo.EstadoEnTracking.TransIn
-                                If CType(o, cTransicion).Origen Is _miCiclo.NuevaTransicíonEstadoOrigen Then
+                                If CType(o, cTransicion).Origen Is _miCiclo.NuevaTransicionEstadoOrigen Then
                                     TransicionExistente = True
                                 End If
                             Next o
                             If TransicionExistente Then
                                 MsgBox(_localization.GetString("IDS_ERROR_TRAN_YAEXISTE"), MsgBoxStyle.Critical, _localization.GetString("IDS_ERROR_TRAN"))
                                 _miCiclo.NuevaTransicionEnTracking = False
-                                _miCiclo.NuevaTransicíonEstadoOrigen = Nothing
+                                _miCiclo.NuevaTransicionEstadoOrigen = Nothing
                                 _miCiclo.NuevaTransicion = False
                                 _miCiclo.EstadoEnTracking = Nothing
                             Else
                                 'Creo la nueva transición entre el estado origen y el estado final
-                                _miCiclo.TransicionEnTracking = _miCiclo.CrearNuevaTransicion(_miCiclo.NuevaTransicíonEstadoOrigen, _miCiclo.EstadoEnTracking)
+                                _miCiclo.TransicionEnTracking = _miCiclo.CrearNuevaTransicion(_miCiclo.NuevaTransicionEstadoOrigen, _miCiclo.EstadoEnTracking)
                                 _miCiclo.NuevaTransicionEnTracking = False
-                                _miCiclo.NuevaTransicíonEstadoOrigen = Nothing
+                                _miCiclo.NuevaTransicionEstadoOrigen = Nothing
                                 _miCiclo.NuevaTransicion = False
                                 _miCiclo.EstadoEnTracking = Nothing
                                 ' Keeping the selection makes the next Paint open the name editor
@@ -493,7 +493,7 @@ Partial Public Class Estados
                             End If
                         End If
                     End If
-                    _miCiclo.NuevaTransicíonArco.GrosorContorno = 1
+                    _miCiclo.NuevaTransicionArco.GrosorContorno = 1
                 End If
                 'Limpio todos los estados entran en tracking
                 If Not _mantenerSeleccion Then
@@ -648,7 +648,7 @@ Partial Public Class Estados
         _miCiclo.TryToSelect(_puntero.X, _puntero.Y, True)
         If _miCiclo.EstadoEnTracking IsNot Nothing Then
             _miCiclo.NuevaTransicion = True
-            _miCiclo.NuevaTransicíonEstadoOrigen = _miCiclo.EstadoEnTracking
+            _miCiclo.NuevaTransicionEstadoOrigen = _miCiclo.EstadoEnTracking
             _miCiclo.EstadoEnTracking = Nothing
             Pinta()
         End If
@@ -661,7 +661,7 @@ Partial Public Class Estados
             'Elimino el dibujo de la nueva transicion si se llega a pulsar escape
             If _miCiclo.NuevaTransicion Then
                 _miCiclo.NuevaTransicion = False
-                _miCiclo.NuevaTransicíonEstadoOrigen = Nothing
+                _miCiclo.NuevaTransicionEstadoOrigen = Nothing
                 _miCiclo.NuevaTransicionEnTracking = False
                 Pinta()
                 Exit Sub
@@ -979,8 +979,8 @@ Partial Public Class Estados
 
     Public Sub RestoreStatesLocationFromXmlWeb(ByVal xml As String, ByVal strSetting As String, ByVal strFile As String)
         ' Fixed surface size for images rendered through this method.
-        Const LARGE_DEFAULT = 980
-        Const HIGHT_DEFAULT = 400
+        Const WIDTH_DEFAULT = 980
+        Const HEIGHT_DEFAULT = 400
 
         Try
             Dim config As New XmlDocument
@@ -992,7 +992,7 @@ Partial Public Class Estados
             ' The bounds are set before restoring so the Resize handler rebuilds the bitmap at 980
             ' by 400 first. This needs Initialize to have run, because Resize skips the rebuild
             ' while _miCiclo is Nothing.
-            Me.SetBounds(0, 0, LARGE_DEFAULT, HIGHT_DEFAULT)
+            Me.SetBounds(0, 0, WIDTH_DEFAULT, HEIGHT_DEFAULT)
             SetBackGroundNONE()
             RestoreFromXML(xml)
             RestoreStatesLocationFromXML(strSetting)

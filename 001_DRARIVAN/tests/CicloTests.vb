@@ -41,7 +41,7 @@ Public Class CicloTests
     Public Sub TryToSelectStartsAPendingTransitionOnlyFromItsOrigin()
         Dim c = Ciclo(NewEstados())
         c.NuevaTransicion = True
-        c.NuevaTransicíonEstadoOrigen = c.Estados("EST_3")
+        c.NuevaTransicionEstadoOrigen = c.Estados("EST_3")
         Assert.True(c.TryToSelect(100, 100, False))
         Assert.False(c.NuevaTransicionEnTracking)
         Assert.True(c.TryToSelect(250, 300, False))

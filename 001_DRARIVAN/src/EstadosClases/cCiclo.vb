@@ -29,7 +29,7 @@ Namespace EstadosClases
         Friend EstadoEnTracking As cEstado
         Friend TransicionEnTracking As cTransicion
 
-        Friend NuevaTransicíonArco As cArco
+        Friend NuevaTransicionArco As cArco
         Friend NuevaTransicion As Boolean
         Friend NuevaTransicionEnTracking As Boolean
 
@@ -73,7 +73,7 @@ Namespace EstadosClases
             EstadosBorrados = New Collection
             TransicionesBorradas = New Collection
 
-            NuevaTransicíonArco = New cArco(Plano, True)
+            NuevaTransicionArco = New cArco(Plano, True)
 
             SetingOrder = False
             NuevaTransicion = False
@@ -83,9 +83,9 @@ Namespace EstadosClases
 
             m_lastxml = ""
 
-            NuevaTransicíonArco.Nombre = "NewTransition"
+            NuevaTransicionArco.Nombre = "NewTransition"
 
-            NuevaTransicíonArco.Text = _localization.GetString("IDS_NUEVA_TRANSICION") '"Nueva transición"
+            NuevaTransicionArco.Text = _localization.GetString("IDS_NUEVA_TRANSICION") '"Nueva transición"
 
             EstadoEnTracking = Nothing
             TransicionEnTracking = Nothing
@@ -195,7 +195,7 @@ Namespace EstadosClases
             TransicionEnTracking = Nothing
             Me.BotonDerecho = botonDerecho
             Dim estado As cEstado = StateAtPoint(x, y)
-            If NuevaTransicion AndAlso Not NuevaTransicionEnTracking AndAlso estado IsNot Nothing AndAlso estado Is NuevaTransicíonEstadoOrigen Then
+            If NuevaTransicion AndAlso Not NuevaTransicionEnTracking AndAlso estado IsNot Nothing AndAlso estado Is NuevaTransicionEstadoOrigen Then
                 NuevaTransicionEnTracking = True
                 Return True
             End If
@@ -344,7 +344,7 @@ Namespace EstadosClases
                 trans.Dibujar()
             Next
             If NuevaTransicion Then
-                NuevaTransicíonArco.Dibujar()
+                NuevaTransicionArco.Dibujar()
                 txttmp = _localization.GetString("IDS_NEW_TRANS") '"Nueva transición"
                 txtanchura = Me.Plano.Tapiz.MeasureString(txttmp, fnt).Width
                 brocha.Color = Color.Red
@@ -398,7 +398,7 @@ Namespace EstadosClases
             Dim fecha As Date
             Dim textoFecha As String
 
-            Dim sourceid As String
+            Dim textotransicion As String
             Dim destid As String
 
             Dim x As Integer
@@ -406,7 +406,7 @@ Namespace EstadosClases
 
             ' Any error jumps to the cleanup label, which passes it on to the caller. A document
             ' that fails part way leaves the cycle partly loaded and not redrawn.
-            On Error GoTo Error_Los_parienes
+            On Error GoTo Finalizar
 
             ' Stored before parsing, so DiscardChanges replays this exact string even if this load
             ' stops early.
@@ -426,7 +426,7 @@ Namespace EstadosClases
             TransicionEnTracking = Nothing
 
             NuevaTransicion = False
-            NuevaTransicíonEstadoOrigen = Nothing
+            NuevaTransicionEstadoOrigen = Nothing
 
             Dim cycle As XmlNode = dom.SelectSingleNode("//CYCLE")
 
@@ -488,7 +488,7 @@ Namespace EstadosClases
             transxml = cycle.SelectSingleNode("//TRANSITIONS").SelectNodes("./TRANSITION")
             For i = 0 To transxml.Count - 1
                 transicionxml = transxml.Item(i)
-                sourceid = transicionxml.Attributes("translatedname").Value
+                textotransicion = transicionxml.Attributes("translatedname").Value
                 textos_ejecucion = transicionxml.SelectNodes("./TEXECUTED")
                 textoejecuciones = ""
                 For j = 0 To textos_ejecucion.Count - 1
@@ -505,7 +505,7 @@ Namespace EstadosClases
                     ' separator. Each execution appends its date and its "by" value.
                     textoejecuciones = textoejecuciones & "\n" & textoFecha & "\n" & textoejecucion.Attributes("by").Value
                 Next
-                trans = New cTransicion(Me, Estados.Item(transicionxml.Attributes("source").Value), Estados.Item(transicionxml.Attributes("destination").Value), transicionxml.Attributes("name").Value, sourceid, textoejecuciones)
+                trans = New cTransicion(Me, Estados.Item(transicionxml.Attributes("source").Value), Estados.Item(transicionxml.Attributes("destination").Value), transicionxml.Attributes("name").Value, textotransicion, textoejecuciones)
                 ' Any recorded execution marks the transition and both of its states as used.
                 If textos_ejecucion.Count > 0 Then
                     trans.Ejecutada = True
@@ -557,7 +557,7 @@ Namespace EstadosClases
             If cycle.Attributes("state").Value <> "" Then EstadoActual = Estados.Item(cycle.Attributes("state").Value)
             Dibujar()
 
-Error_Los_parienes:
+Finalizar:
 
             trans = Nothing
             estado = Nothing
@@ -578,10 +578,10 @@ Error_Los_parienes:
         Friend Function PersistToXML() As String
             ' On error the label still returns dom.OuterXml, so a failure yields whatever was
             ' built so far instead of throwing.
-            On Error GoTo Error_Los_parienes
+            On Error GoTo Finalizar
             Dim dom As New XmlDocument
 
-            Dim cycleNode As XmlNode
+            Dim xndCurrent As XmlNode
             Dim root As XmlNode
             Dim statesroot As XmlNode
             Dim transitionsroot As XmlNode
@@ -589,218 +589,218 @@ Error_Los_parienes:
             Dim estado As cEstado
             Dim trans As cTransicion
 
-            cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "CYCLE", "")
-            cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-            cycleNode.Attributes("name").Value = m_strName
+            xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "CYCLE", "")
+            xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+            xndCurrent.Attributes("name").Value = m_strName
 
-            cycleNode.Attributes.Append(dom.CreateAttribute("id"))
-            cycleNode.Attributes("id").Value = m_lId
+            xndCurrent.Attributes.Append(dom.CreateAttribute("id"))
+            xndCurrent.Attributes("id").Value = m_lId
 
-            cycleNode.Attributes.Append(dom.CreateAttribute("translatedname"))
-            cycleNode.Attributes("translatedname").Value = m_strTranslatedName
+            xndCurrent.Attributes.Append(dom.CreateAttribute("translatedname"))
+            xndCurrent.Attributes("translatedname").Value = m_strTranslatedName
 
-            cycleNode.Attributes.Append(dom.CreateAttribute("application"))
-            cycleNode.Attributes("application").Value = m_strAppName
+            xndCurrent.Attributes.Append(dom.CreateAttribute("application"))
+            xndCurrent.Attributes("application").Value = m_strAppName
 
-            cycleNode.Attributes.Append(dom.CreateAttribute("state"))
+            xndCurrent.Attributes.Append(dom.CreateAttribute("state"))
             If EstadoActual Is Nothing Then
-                cycleNode.Attributes("state").Value = ""
+                xndCurrent.Attributes("state").Value = ""
             Else
-                cycleNode.Attributes("state").Value = EstadoActual.Id
+                xndCurrent.Attributes("state").Value = EstadoActual.Id
             End If
 
-            root = cycleNode
-            dom.AppendChild(cycleNode)
+            root = xndCurrent
+            dom.AppendChild(xndCurrent)
 
-            cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "STATES", "")
-            root.AppendChild(cycleNode)
-            statesroot = cycleNode
+            xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "STATES", "")
+            root.AppendChild(xndCurrent)
+            statesroot = xndCurrent
 
             For Each estado In Estados
-                cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
+                xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-                cycleNode.Attributes("name").Value = estado.Id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+                xndCurrent.Attributes("name").Value = estado.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("order"))
-                cycleNode.Attributes("order").Value = estado.Order
+                xndCurrent.Attributes.Append(dom.CreateAttribute("order"))
+                xndCurrent.Attributes("order").Value = estado.Order
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("inicial"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("inicial"))
                 If estado.Inicial Then
-                    cycleNode.Attributes("inicial").Value = "1"
+                    xndCurrent.Attributes("inicial").Value = "1"
                 Else
-                    cycleNode.Attributes("inicial").Value = "0"
+                    xndCurrent.Attributes("inicial").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("new"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("new"))
                 If estado.Nuevo Then
-                    cycleNode.Attributes("new").Value = "1"
+                    xndCurrent.Attributes("new").Value = "1"
                 Else
-                    cycleNode.Attributes("new").Value = "0"
+                    xndCurrent.Attributes("new").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("modified"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("modified"))
                 If estado.Modificado Then
-                    cycleNode.Attributes("modified").Value = "1"
+                    xndCurrent.Attributes("modified").Value = "1"
                 Else
-                    cycleNode.Attributes("modified").Value = "0"
+                    xndCurrent.Attributes("modified").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("deleted"))
-                cycleNode.Attributes("deleted").Value = "0"
+                xndCurrent.Attributes.Append(dom.CreateAttribute("deleted"))
+                xndCurrent.Attributes("deleted").Value = "0"
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("x"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("x"))
                 ' CInt rounds to the nearest whole number, with halves going to even. The location
                 ' export uses CLng instead.
-                cycleNode.Attributes("x").Value = CInt(estado.X)
+                xndCurrent.Attributes("x").Value = CInt(estado.X)
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("y"))
-                cycleNode.Attributes("y").Value = CInt(estado.Y)
+                xndCurrent.Attributes.Append(dom.CreateAttribute("y"))
+                xndCurrent.Attributes("y").Value = CInt(estado.Y)
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("translatedname"))
-                cycleNode.Attributes("translatedname").Value = estado.Text
+                xndCurrent.Attributes.Append(dom.CreateAttribute("translatedname"))
+                xndCurrent.Attributes("translatedname").Value = estado.Text
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("tooltip"))
-                cycleNode.Attributes("tooltip").Value = estado.Tooltip
+                xndCurrent.Attributes.Append(dom.CreateAttribute("tooltip"))
+                xndCurrent.Attributes("tooltip").Value = estado.Tooltip
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("color"))
-                cycleNode.Attributes("color").Value = estado.HexColor
+                xndCurrent.Attributes.Append(dom.CreateAttribute("color"))
+                xndCurrent.Attributes("color").Value = estado.HexColor
 
-                statesroot.AppendChild(cycleNode)
+                statesroot.AppendChild(xndCurrent)
             Next
-            cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITIONS", "")
-            root.AppendChild(cycleNode)
-            transitionsroot = cycleNode
+            xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITIONS", "")
+            root.AppendChild(xndCurrent)
+            transitionsroot = xndCurrent
             For Each trans In Transiciones
-                cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITION", "")
-                cycleNode.Attributes.Append(dom.CreateAttribute("source"))
-                cycleNode.Attributes("source").Value = trans.Origen.Id
+                xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITION", "")
+                xndCurrent.Attributes.Append(dom.CreateAttribute("source"))
+                xndCurrent.Attributes("source").Value = trans.Origen.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("destination"))
-                cycleNode.Attributes("destination").Value = trans.Destino.Id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("destination"))
+                xndCurrent.Attributes("destination").Value = trans.Destino.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-                cycleNode.Attributes("name").Value = trans.id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+                xndCurrent.Attributes("name").Value = trans.id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("new"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("new"))
                 If trans.Nueva Then
-                    cycleNode.Attributes("new").Value = "1"
+                    xndCurrent.Attributes("new").Value = "1"
                 Else
-                    cycleNode.Attributes("new").Value = "0"
+                    xndCurrent.Attributes("new").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("modified"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("modified"))
                 If trans.Modificada Then
-                    cycleNode.Attributes("modified").Value = "1"
+                    xndCurrent.Attributes("modified").Value = "1"
                 Else
-                    cycleNode.Attributes("modified").Value = "0"
+                    xndCurrent.Attributes("modified").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("deleted"))
-                cycleNode.Attributes("deleted").Value = "0"
+                xndCurrent.Attributes.Append(dom.CreateAttribute("deleted"))
+                xndCurrent.Attributes("deleted").Value = "0"
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("translatedname"))
-                cycleNode.Attributes("translatedname").Value = trans.TextoBase
+                xndCurrent.Attributes.Append(dom.CreateAttribute("translatedname"))
+                xndCurrent.Attributes("translatedname").Value = trans.TextoBase
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("tooltip"))
-                cycleNode.Attributes("tooltip").Value = trans.Tooltip
+                xndCurrent.Attributes.Append(dom.CreateAttribute("tooltip"))
+                xndCurrent.Attributes("tooltip").Value = trans.Tooltip
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("autoexec"))
-                cycleNode.Attributes("autoexec").Value = trans.AutoExecType
+                xndCurrent.Attributes.Append(dom.CreateAttribute("autoexec"))
+                xndCurrent.Attributes("autoexec").Value = trans.AutoExecType
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("autoexec_p1"))
-                cycleNode.Attributes("autoexec_p1").Value = trans.AutoExecParam1
+                xndCurrent.Attributes.Append(dom.CreateAttribute("autoexec_p1"))
+                xndCurrent.Attributes("autoexec_p1").Value = trans.AutoExecParam1
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("autoexec_p2"))
-                cycleNode.Attributes("autoexec_p2").Value = trans.AutoExecParam2
+                xndCurrent.Attributes.Append(dom.CreateAttribute("autoexec_p2"))
+                xndCurrent.Attributes("autoexec_p2").Value = trans.AutoExecParam2
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("preguntarfecha"))
-                cycleNode.Attributes("preguntarfecha").Value = trans.PreguntarFecha
+                xndCurrent.Attributes.Append(dom.CreateAttribute("preguntarfecha"))
+                xndCurrent.Attributes("preguntarfecha").Value = trans.PreguntarFecha
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("autopublicar"))
-                cycleNode.Attributes("autopublicar").Value = trans.AutoPublicar
-                transitionsroot.AppendChild(cycleNode)
+                xndCurrent.Attributes.Append(dom.CreateAttribute("autopublicar"))
+                xndCurrent.Attributes("autopublicar").Value = trans.AutoPublicar
+                transitionsroot.AppendChild(xndCurrent)
             Next
-            cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "DELETEDSTATES", "")
-            root.AppendChild(cycleNode)
-            statesroot = cycleNode
+            xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "DELETEDSTATES", "")
+            root.AppendChild(xndCurrent)
+            statesroot = xndCurrent
 
             For Each estado In EstadosBorrados
                 ' Deleted states carry only name, flags, position and text; order, inicial,
                 ' tooltip and colour are not written.
-                cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
+                xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-                cycleNode.Attributes("name").Value = estado.Id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+                xndCurrent.Attributes("name").Value = estado.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("new"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("new"))
                 If estado.Nuevo Then
-                    cycleNode.Attributes("new").Value = "1"
+                    xndCurrent.Attributes("new").Value = "1"
                 Else
-                    cycleNode.Attributes("new").Value = "0"
+                    xndCurrent.Attributes("new").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("modified"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("modified"))
                 If estado.Modificado Then
-                    cycleNode.Attributes("modified").Value = "1"
+                    xndCurrent.Attributes("modified").Value = "1"
                 Else
-                    cycleNode.Attributes("modified").Value = "0"
+                    xndCurrent.Attributes("modified").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("deleted"))
-                cycleNode.Attributes("deleted").Value = "1"
+                xndCurrent.Attributes.Append(dom.CreateAttribute("deleted"))
+                xndCurrent.Attributes("deleted").Value = "1"
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("x"))
-                cycleNode.Attributes("x").Value = CInt(estado.X)
+                xndCurrent.Attributes.Append(dom.CreateAttribute("x"))
+                xndCurrent.Attributes("x").Value = CInt(estado.X)
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("y"))
-                cycleNode.Attributes("y").Value = CInt(estado.Y)
+                xndCurrent.Attributes.Append(dom.CreateAttribute("y"))
+                xndCurrent.Attributes("y").Value = CInt(estado.Y)
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("translatedname"))
-                cycleNode.Attributes("translatedname").Value = estado.Text
+                xndCurrent.Attributes.Append(dom.CreateAttribute("translatedname"))
+                xndCurrent.Attributes("translatedname").Value = estado.Text
 
-                statesroot.AppendChild(cycleNode)
+                statesroot.AppendChild(xndCurrent)
             Next
-            cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "DELETEDTRANSITIONS", "")
-            root.AppendChild(cycleNode)
-            transitionsroot = cycleNode
+            xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "DELETEDTRANSITIONS", "")
+            root.AppendChild(xndCurrent)
+            transitionsroot = xndCurrent
 
             For Each trans In TransicionesBorradas
-                cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITION", "")
+                xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "TRANSITION", "")
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("source"))
-                cycleNode.Attributes("source").Value = trans.Origen.Id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("source"))
+                xndCurrent.Attributes("source").Value = trans.Origen.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("destination"))
-                cycleNode.Attributes("destination").Value = trans.Destino.Id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("destination"))
+                xndCurrent.Attributes("destination").Value = trans.Destino.Id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-                cycleNode.Attributes("name").Value = trans.id
+                xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+                xndCurrent.Attributes("name").Value = trans.id
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("new"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("new"))
                 If trans.Nueva Then
-                    cycleNode.Attributes("new").Value = "1"
+                    xndCurrent.Attributes("new").Value = "1"
                 Else
-                    cycleNode.Attributes("new").Value = "0"
+                    xndCurrent.Attributes("new").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("modified"))
+                xndCurrent.Attributes.Append(dom.CreateAttribute("modified"))
                 If trans.Modificada Then
-                    cycleNode.Attributes("modified").Value = "1"
+                    xndCurrent.Attributes("modified").Value = "1"
                 Else
-                    cycleNode.Attributes("modified").Value = "0"
+                    xndCurrent.Attributes("modified").Value = "0"
                 End If
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("deleted"))
-                cycleNode.Attributes("deleted").Value = "1"
+                xndCurrent.Attributes.Append(dom.CreateAttribute("deleted"))
+                xndCurrent.Attributes("deleted").Value = "1"
 
-                cycleNode.Attributes.Append(dom.CreateAttribute("translatedname"))
-                cycleNode.Attributes("translatedname").Value = trans.TextoBase
+                xndCurrent.Attributes.Append(dom.CreateAttribute("translatedname"))
+                xndCurrent.Attributes("translatedname").Value = trans.TextoBase
 
-                transitionsroot.AppendChild(cycleNode)
+                transitionsroot.AppendChild(xndCurrent)
             Next
-Error_Los_parienes:
-            cycleNode = Nothing
+Finalizar:
+            xndCurrent = Nothing
             root = Nothing
             statesroot = Nothing
             transitionsroot = Nothing
@@ -817,36 +817,36 @@ Error_Los_parienes:
         ''' </summary>
         Friend Function PersistStatesLocationToXML() As String
             Dim dom As XmlDocument
-            Dim cycleNode As XmlNode
+            Dim xndCurrent As XmlNode
             Dim root As XmlNode
             Dim estado As cEstado
             Try
                 dom = New XmlDocument()
-                cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "STATES", "")
-                dom.AppendChild(cycleNode)
-                root = cycleNode
+                xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "STATES", "")
+                dom.AppendChild(xndCurrent)
+                root = xndCurrent
 
                 For Each estado In Estados
-                    cycleNode = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
+                    xndCurrent = dom.CreateNode(Xml.XmlNodeType.Element, "STATE", "")
 
 
-                    cycleNode.Attributes.Append(dom.CreateAttribute("name"))
-                    cycleNode.Attributes("name").Value = estado.Id
+                    xndCurrent.Attributes.Append(dom.CreateAttribute("name"))
+                    xndCurrent.Attributes("name").Value = estado.Id
 
-                    cycleNode.Attributes.Append(dom.CreateAttribute("x"))
-                    cycleNode.Attributes("x").Value = CLng(estado.X)
+                    xndCurrent.Attributes.Append(dom.CreateAttribute("x"))
+                    xndCurrent.Attributes("x").Value = CLng(estado.X)
 
-                    cycleNode.Attributes.Append(dom.CreateAttribute("y"))
-                    cycleNode.Attributes("y").Value = CLng(estado.Y)
+                    xndCurrent.Attributes.Append(dom.CreateAttribute("y"))
+                    xndCurrent.Attributes("y").Value = CLng(estado.Y)
 
-                    root.AppendChild(cycleNode)
+                    root.AppendChild(xndCurrent)
                 Next
                 PersistStatesLocationToXML = dom.OuterXml
 
             Catch ex As Exception
                 Throw
             Finally
-                cycleNode = Nothing
+                xndCurrent = Nothing
                 root = Nothing
                 estado = Nothing
             End Try
@@ -959,7 +959,7 @@ Error_Los_parienes:
             Call Dibujar()
         End Sub
 
-        Friend Property NuevaTransicíonEstadoOrigen() As cEstado
+        Friend Property NuevaTransicionEstadoOrigen() As cEstado
             Get
                 Return m_nuevatransicionestadoorigen
             End Get
@@ -969,11 +969,11 @@ Error_Los_parienes:
                 ' it was.
                 m_nuevatransicionestadoorigen = value
                 If Not value Is Nothing Then
-                    m_nuevatransicionestadoorigen.Circulo.ArcoA(New cPunto(Me.Plano, False, m_nuevatransicionestadoorigen.Circulo.Centro.X + 1, m_nuevatransicionestadoorigen.Circulo.Centro.Y - 100), True, True, NuevaTransicíonArco)
-                    NuevaTransicíonArco.ColorContorno = Color.Red
-                    NuevaTransicíonArco.ColorRelleno = Color.Red
-                    NuevaTransicíonArco.ColorTexto = Color.Black
-                    NuevaTransicíonArco.GrosorContorno = 1
+                    m_nuevatransicionestadoorigen.Circulo.ArcoA(New cPunto(Me.Plano, False, m_nuevatransicionestadoorigen.Circulo.Centro.X + 1, m_nuevatransicionestadoorigen.Circulo.Centro.Y - 100), True, True, NuevaTransicionArco)
+                    NuevaTransicionArco.ColorContorno = Color.Red
+                    NuevaTransicionArco.ColorRelleno = Color.Red
+                    NuevaTransicionArco.ColorTexto = Color.Black
+                    NuevaTransicionArco.GrosorContorno = 1
                 End If
             End Set
         End Property

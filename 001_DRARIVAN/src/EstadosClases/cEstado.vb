@@ -168,8 +168,8 @@ Namespace EstadosClases
                 m_Circulo.Y = y
                 ' While this state is the origin of the transition being created, the pending arc
                 ' is re-aimed from the moved circle to a point 1 right and 100 above its centre.
-                If MiCiclo.NuevaTransicíonEstadoOrigen Is Me Then
-                    Circulo.ArcoA(New cPunto(MiCiclo.Plano, False, Circulo.Centro.X + 1, Circulo.Centro.Y - 100), True, True, MiCiclo.NuevaTransicíonArco)
+                If MiCiclo.NuevaTransicionEstadoOrigen Is Me Then
+                    Circulo.ArcoA(New cPunto(MiCiclo.Plano, False, Circulo.Centro.X + 1, Circulo.Centro.Y - 100), True, True, MiCiclo.NuevaTransicionArco)
                 End If
                 ok = True
             Else

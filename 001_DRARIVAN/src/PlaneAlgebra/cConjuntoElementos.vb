@@ -91,15 +91,15 @@ Namespace PlaneAlgebra
         ''' descendant are rejected.
         ''' </summary>
         Private Function EsElemento(ByVal value As cElemento) As Boolean
-            Dim Par As Boolean = False
+            Dim valido As Boolean = False
             'retornara true si su tipo exacto esta
             'en la lista de miembros de la clase base
-            If value.GetType Is GetType(cCirculo) Then Par = True
-            If value.GetType Is GetType(cArco) Then Par = True
-            If value.GetType Is GetType(cPunto) Then Par = True
-            If value.GetType Is GetType(cVector) Then Par = True
-            If value.GetType Is GetType(cPoligono) Then Par = True
-            Return Par
+            If value.GetType Is GetType(cCirculo) Then valido = True
+            If value.GetType Is GetType(cArco) Then valido = True
+            If value.GetType Is GetType(cPunto) Then valido = True
+            If value.GetType Is GetType(cVector) Then valido = True
+            If value.GetType Is GetType(cPoligono) Then valido = True
+            Return valido
         End Function
         Protected Overrides Sub OnInsert(ByVal index As Integer, ByVal value As Object)
             'Si el tipo de este objeto no corresponde a un descendiente

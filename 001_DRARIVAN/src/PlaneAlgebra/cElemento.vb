@@ -194,19 +194,19 @@ Namespace PlaneAlgebra
         ''' shifting it right.
         ''' </summary>
         Private Sub UpdateRectanguloCirculo()
-            Dim flag As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
+            Dim fuente As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
             Dim formato As New Drawing.StringFormat()
             Dim tamanio As New SizeF
 
             formato.Alignment = StringAlignment.Center
-            tamanio = Me.MiPlano.Tapiz.MeasureString(Me.NameOrText, flag, CInt(anchotexto - 4), formato)
+            tamanio = Me.MiPlano.Tapiz.MeasureString(Me.NameOrText, fuente, CInt(anchotexto - 4), formato)
 
             rectangulo.X = Me.X - tamanio.Width / 2 + 2
             rectangulo.Y = Me.Y - tamanio.Height / 2
             rectangulo.Width = tamanio.Width
             rectangulo.Height = tamanio.Height
 
-            flag.Dispose()
+            fuente.Dispose()
             formato.Dispose()
             tamanio = Nothing
         End Sub
@@ -263,23 +263,23 @@ Namespace PlaneAlgebra
         End Function
 
         Friend Overrides Sub Dibujar()
-            Dim llave1 As New Pen(Me.ColorContorno, Me.GrosorContorno)
+            Dim lapiz1 As New Pen(Me.ColorContorno, Me.GrosorContorno)
             Dim pincel1 As New SolidBrush(Me.ColorRelleno)
             Dim pincel2 As New SolidBrush(Me.ColorTexto)
-            Dim flag As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
+            Dim fuente As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
             Dim formato As New Drawing.StringFormat()
 
             Me.MiPlano.Tapiz.FillEllipse(pincel1, Me.X - Me.radio, Me.Y - Me.radio, 2 * Me.radio, 2 * Me.radio)
-            Me.MiPlano.Tapiz.DrawEllipse(llave1, Me.X - Me.radio, Me.Y - Me.radio, 2 * Me.radio, 2 * Me.radio)
+            Me.MiPlano.Tapiz.DrawEllipse(lapiz1, Me.X - Me.radio, Me.Y - Me.radio, 2 * Me.radio, 2 * Me.radio)
             If Me.DibujarNombre = True Then
                 formato.Alignment = StringAlignment.Center
                 UpdateRectanguloCirculo()
-                Me.MiPlano.Tapiz.DrawString(Me.NameOrText, flag, pincel2, Me.rectangulo, formato)
+                Me.MiPlano.Tapiz.DrawString(Me.NameOrText, fuente, pincel2, Me.rectangulo, formato)
             End If
-            llave1.Dispose()
+            lapiz1.Dispose()
             pincel1.Dispose()
             pincel2.Dispose()
-            flag.Dispose()
+            fuente.Dispose()
             formato.Dispose()
         End Sub
 
@@ -300,10 +300,10 @@ Namespace PlaneAlgebra
 
         ' Para dibujar el ciruclo al momento de creación y así ver cómo queda el arco
         Friend Sub DibujarArco(angulostart As Single, angulotrazo As Single)
-            Dim llave1 As New Pen(Color.Black)
-            Me.MiPlano.Tapiz.DrawArc(llave1, Me.X - Me.radio, Me.Y - Me.radio, _
+            Dim lapiz1 As New Pen(Color.Black)
+            Me.MiPlano.Tapiz.DrawArc(lapiz1, Me.X - Me.radio, Me.Y - Me.radio, _
                     2 * Me.radio, 2 * Me.radio, angulostart, angulotrazo)
-            llave1.Dispose()
+            lapiz1.Dispose()
         End Sub
 
         ''' <summary>
@@ -432,7 +432,7 @@ Namespace PlaneAlgebra
             DY = puntoDestino.Y
 
             ' Any runtime error from here on makes the function return Nothing instead of raising.
-            On Error GoTo L0
+            On Error GoTo ErrorCalculo
             'Define el radio y los dos círculos para los posibles arcos
             cicleradio = CSng(Math.Sqrt((DX - OX) ^ 2 + (DY - OY) ^ 2) / 2)
 
@@ -508,7 +508,7 @@ Namespace PlaneAlgebra
             Else
                 Return ZARCO
             End If
-L0:
+ErrorCalculo:
             Return Nothing
         End Function
 
@@ -562,16 +562,16 @@ L0:
         ''' 70 with the default 10 accepts 60 to 80.
         ''' </summary>
         Friend Overrides Function EsPuntoInterior(ByVal x As Integer, ByVal y As Integer) As Boolean
-            Dim llave1 As New cVector(Me.MiPlano, False)
+            Dim vtemp As New cVector(Me.MiPlano, False)
             Dim angulo As Single
             Dim pertenece As Boolean = False
             Dim tienemodulo As Boolean = False
 
-            llave1.X = Me.X
-            llave1.Y = Me.Y
-            llave1.Extremo.X = x
-            llave1.Extremo.Y = y
-            angulo = llave1.AnguloPolar
+            vtemp.X = Me.X
+            vtemp.Y = Me.Y
+            vtemp.Extremo.X = x
+            vtemp.Extremo.Y = y
+            angulo = vtemp.AnguloPolar
 
             ' A sweep that passes 360 is split in two: start 300 with sweep 100 accepts 300–360
             ' and 0–40.
@@ -581,8 +581,8 @@ L0:
             Else
                 pertenece = (angulo >= Me.AnguloStart And angulo <= (Me.AnguloStart + Me.AnguloTrazo))
             End If
-            tienemodulo = (llave1.Modulo > Me.radio - Me.DistanciaDeSeleccion And _
-                            llave1.Modulo < Me.radio + Me.DistanciaDeSeleccion)
+            tienemodulo = (vtemp.Modulo > Me.radio - Me.DistanciaDeSeleccion And _
+                            vtemp.Modulo < Me.radio + Me.DistanciaDeSeleccion)
             Return (pertenece And tienemodulo)
         End Function
 
@@ -636,7 +636,7 @@ L0:
 
         Friend Overrides Sub Dibujar()
             Dim lapiz1 As Drawing.Pen = New Pen(Me.ColorContorno, Me.GrosorContorno)
-            Dim flag As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
+            Dim fuente As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
             Dim pincel2 As SolidBrush = New SolidBrush(Me.ColorTexto)
             Dim formato As Drawing.StringFormat = New StringFormat
 
@@ -647,13 +647,13 @@ L0:
                 Dim texto As String = NameOrText.Replace("\n", vbNewLine)
                 formato.Alignment = StringAlignment.Center
                 UpdateRectanguloArco()
-                Me.MiPlano.Tapiz.DrawString(texto, flag, pincel2, Me.rectangulo, formato)
+                Me.MiPlano.Tapiz.DrawString(texto, fuente, pincel2, Me.rectangulo, formato)
             End If
             ' The clockwise head sits at PuntoFinal and the anticlockwise head at PuntoInicial.
             If Me.DibujarFlechaClockWise = True Then Me.DibujarPunta(True)
             If Me.DibujarFlechaAntiClockWise = True Then Me.DibujarPunta(False)
             lapiz1.Dispose()
-            flag.Dispose()
+            fuente.Dispose()
             pincel2.Dispose()
             formato.Dispose()
         End Sub
@@ -756,7 +756,7 @@ L0:
         ''' DibujarNombreInterno. The result goes into the inherited rectangulo that Dibujar uses.
         ''' </summary>
         Friend Sub UpdateRectanguloArco()
-            Dim flag As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
+            Dim fuente As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
             Dim formato As New Drawing.StringFormat
             Dim tamanio As New SizeF
             Dim anchotexto As Single
@@ -770,7 +770,7 @@ L0:
             ' span of 60 gives 45, raised to 80.
             anchotexto = CSng(Math.Abs(Me.PuntoFinal.X - Me.PuntoInicial.X) * 0.75)
             If anchotexto < 80 Then anchotexto = 80
-            tamanio = Me.MiPlano.Tapiz.MeasureString(texto, flag, CInt(anchotexto), formato)
+            tamanio = Me.MiPlano.Tapiz.MeasureString(texto, fuente, CInt(anchotexto), formato)
 
             vtemp = New cVector(Me.MiPlano, False)
             vtemp.X = Me.Centro.X
@@ -808,7 +808,7 @@ L0:
             Me.rectangulo.Y = CSng(ytexto - tamanio.Height / 2)
             Me.rectangulo.Width = tamanio.Width
             Me.rectangulo.Height = tamanio.Height
-            flag.Dispose()
+            fuente.Dispose()
             formato.Dispose()
         End Sub
     End Class
@@ -875,28 +875,28 @@ L0:
         End Function
 
         Friend Overrides Sub Dibujar()
-            Dim lapiz1 As New SolidBrush(Me.ColorContorno)
+            Dim pincel1 As New SolidBrush(Me.ColorContorno)
             Dim pincel2 As New SolidBrush(Me.ColorTexto)
-            Dim flag As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
+            Dim fuente As New Drawing.Font(Me.Font, Me.FontSize, Me.FontStyle)
             Dim formato As New Drawing.StringFormat()
             Dim rect As New RectangleF
             Dim tamanio As New SizeF
 
-            Me.MiPlano.Tapiz.FillEllipse(lapiz1, Me.X - 2, Me.Y - 2, 4, 4)
+            Me.MiPlano.Tapiz.FillEllipse(pincel1, Me.X - 2, Me.Y - 2, 4, 4)
             If Me.DibujarNombre = True Then
                 formato.Alignment = StringAlignment.Center
-                tamanio = Me.MiPlano.Tapiz.MeasureString(Me.NameOrText, flag, 80, formato)
+                tamanio = Me.MiPlano.Tapiz.MeasureString(Me.NameOrText, fuente, 80, formato)
                 ' The label box ends at the point, with its bottom-right corner on the point
                 ' itself and text wrapped at 80 pixels.
                 rect.X = Me.X - tamanio.Width
                 rect.Y = Me.Y - tamanio.Height
                 rect.Width = tamanio.Width
                 rect.Height = tamanio.Height
-                Me.MiPlano.Tapiz.DrawString(Me.NameOrText, flag, pincel2, rect, formato)
+                Me.MiPlano.Tapiz.DrawString(Me.NameOrText, fuente, pincel2, rect, formato)
             End If
-            lapiz1.Dispose()
+            pincel1.Dispose()
             pincel2.Dispose()
-            flag.Dispose()
+            fuente.Dispose()
             formato.Dispose()
         End Sub
 

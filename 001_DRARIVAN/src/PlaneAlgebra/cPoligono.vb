@@ -36,7 +36,7 @@ Namespace PlaneAlgebra
         ''' </summary>
         Friend Overrides Function EsPuntoInterior(ByVal x As Integer, ByVal y As Integer) As Boolean
             Dim numeroperfil, p1x, p1y, p2x, p2y As Integer
-            Dim variable1 As Integer
+            Dim vertice As Integer
 
             numeroperfil = 0
             p1x = Me.Puntos(0).X - x
@@ -44,11 +44,11 @@ Namespace PlaneAlgebra
 
             ' An edge counts only when it goes from y <= 0 to y > 0 or back. This half-open rule
             ' keeps a vertex lying on the ray from being counted by both edges that meet there.
-            For variable1 = 1 To Me.m_items + 1
+            For vertice = 1 To Me.m_items + 1
 
                 'las coordenadas relativas a (X,Y) del vertice actual son (p2x,p2y)
-                p2x = Me.Puntos(variable1 Mod (Me.m_items + 1)).X - x
-                p2y = Me.Puntos(variable1 Mod (Me.m_items + 1)).Y - y
+                p2x = Me.Puntos(vertice Mod (Me.m_items + 1)).X - x
+                p2y = Me.Puntos(vertice Mod (Me.m_items + 1)).Y - y
                 'La arista actual va desde el punto anterior p1x,p1y al actual p2x,p2y
 
                 'Comprobamos si la recta HORIZONTAL que pasa por X,Y interseca
@@ -187,9 +187,9 @@ Namespace PlaneAlgebra
             If index > Me.m_items Or index < 0 Then
                 Return Nothing
             Else
-                Dim arriba As New cPunto(Me.MiPlano, False, Me.m_Puntos(index).X, Me.m_Puntos(index).Y)
-                arriba.Nombre = Me.Nombre & "-p" & index.ToString
-                Return arriba
+                Dim punto As New cPunto(Me.MiPlano, False, Me.m_Puntos(index).X, Me.m_Puntos(index).Y)
+                punto.Nombre = Me.Nombre & "-p" & index.ToString
+                Return punto
             End If
         End Function
         Friend ReadOnly Property PuntosUBound() As Integer
