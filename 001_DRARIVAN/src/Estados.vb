@@ -296,20 +296,18 @@ Partial Public Class Estados
         ' null-checked again here. A selected transition takes precedence over a selected state.
         If _mantenerSeleccion Then
             If _miCiclo.TransicionEnTracking IsNot Nothing Then
-                If _miCiclo.TransicionEnTracking IsNot Nothing Then
-                    ' The box is 2 px taller at each edge and 10 px wider at each side than the
-                    ' label rectangle. For example, a label at (100,40) sized 60x14 gives a box at
-                    ' (90,38) sized 80x18.
-                    TXT.Top = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Top - 2, Integer)
-                    TXT.Height = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Height + 4, Integer)
-                    TXT.Left = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Left - 10, Integer)
-                    TXT.Width = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Width + 20, Integer)
-                    TXT.TextAlign = HorizontalAlignment.Center
-                    TXT.Visible = True
-                    TXT.Text = _miCiclo.TransicionEnTracking.TextoBase
-                    TXT.SelectAll()
-                    TXT.Focus()
-                End If
+                ' The box is 2 px taller at each edge and 10 px wider at each side than the
+                ' label rectangle. For example, a label at (100,40) sized 60x14 gives a box at
+                ' (90,38) sized 80x18.
+                TXT.Top = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Top - 2, Integer)
+                TXT.Height = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Height + 4, Integer)
+                TXT.Left = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Left - 10, Integer)
+                TXT.Width = CType(_miCiclo.TransicionEnTracking.Arco.rectangulo.Width + 20, Integer)
+                TXT.TextAlign = HorizontalAlignment.Center
+                TXT.Visible = True
+                TXT.Text = _miCiclo.TransicionEnTracking.TextoBase
+                TXT.SelectAll()
+                TXT.Focus()
             Else
                 If _miCiclo.EstadoEnTracking IsNot Nothing Then
                     TXT.Top = CType(_miCiclo.EstadoEnTracking.Rectangulo.Top - 2, Integer)
@@ -374,14 +372,14 @@ Partial Public Class Estados
                 If e.Y > Height - _miCiclo.EstadoEnTracking.Circulo.radio Then mY = CType(Height - _miCiclo.EstadoEnTracking.Circulo.radio, Long)
                 If e.Y < _miCiclo.EstadoEnTracking.Circulo.radio Then mY = CType(_miCiclo.EstadoEnTracking.Circulo.radio, Long)
 
-                _miCiclo.EstadoEnTracking.SetPos(CType(mX, Single), CType(mY, Single), False)
+                _miCiclo.EstadoEnTracking.SetPos(mX, mY, False)
 
                 Pinta()
                 RaiseEvent MoverPosicionEstado()
             ElseIf _miCiclo.NuevaTransicion And _miCiclo.NuevaTransicionEnTracking And e.Button = Windows.Forms.MouseButtons.Left Then
                 ' Within 75 px of the origin centre the preview arc and _puntero are left as they
                 ' were. MouseUp then resolves the target at that last accepted point.
-                If _miCiclo.NuevaTransicionEstadoOrigen.Circulo.Centro.DistanciaA(CType(e.X, Single), CType(e.Y, Single)) < 75 Then Exit Sub
+                If _miCiclo.NuevaTransicionEstadoOrigen.Circulo.Centro.DistanciaA(e.X, e.Y) < 75 Then Exit Sub
                 ' The preview end is clamped to 1..Width and 1..Height.
                 If e.X > Width Then mX = Width
                 If e.X < 1 Then mX = 1
@@ -423,8 +421,7 @@ Partial Public Class Estados
                     _miCiclo.SetingOrderNum += 1
                     miEstado.Order = _miCiclo.SetingOrderNum
                     'Reviso el resto de estados si tienen un valor superiororden mayor o igual pongo que sea superior
-                    For Each Obj In _miCiclo.Estados
-                        Dim item As cEstado = CType(Obj, cEstado)
+                    For Each item As cEstado In _miCiclo.Estados
                         If item IsNot miEstado And item.Order >= _miCiclo.SetingOrderNum Then
                             item.Order += CByte(1)
                         End If
@@ -461,15 +458,14 @@ Partial Public Class Estados
                         Else
                             'Compruebo si ya hay TRANSICION igual
                             Dim TransicionExistente As Boolean = False
-                            Dim o As Object
                             ' Only one transition is allowed per ordered pair. Only the target's
                             ' incoming list is checked, so the opposite direction is still
                             ' allowed.
-                            For Each o In _miCiclo.EstadoEnTracking.TransIn
-                                If CType(o, cTransicion).Origen Is _miCiclo.NuevaTransicionEstadoOrigen Then
+                            For Each trans As cTransicion In _miCiclo.EstadoEnTracking.TransIn
+                                If trans.Origen Is _miCiclo.NuevaTransicionEstadoOrigen Then
                                     TransicionExistente = True
                                 End If
-                            Next o
+                            Next
                             If TransicionExistente Then
                                 MsgBox(_localization.GetString("IDS_ERROR_TRAN_YAEXISTE"), MsgBoxStyle.Critical, _localization.GetString("IDS_ERROR_TRAN"))
                                 _miCiclo.NuevaTransicionEnTracking = False
@@ -724,8 +720,7 @@ Partial Public Class Estados
             RaiseEvent ReordenarEstados()
         Else
             'Desmarco el resto de estados y marco éste como inicial
-            For Each Obj In _miCiclo.Estados
-                Dim item As cEstado = CType(Obj, cEstado)
+            For Each item As cEstado In _miCiclo.Estados
                 item.Inicial = False
             Next
             miEstado.Inicial = True
@@ -747,8 +742,7 @@ Partial Public Class Estados
         If Not _miCiclo.EstadoEnTracking Is Nothing And m_EditingTooltip = False Then
             Dim miExiste As Boolean
             miExiste = False
-            For Each Obj In _miCiclo.Estados
-                Dim item As cEstado = CType(Obj, cEstado)
+            For Each item As cEstado In _miCiclo.Estados
                 ' The state being renamed is skipped by Id, so keeping its current name is not
                 ' reported as a duplicate. Names are compared exactly, after trimming.
                 If item.Id <> _miCiclo.EstadoEnTracking.Id Then
@@ -824,8 +818,7 @@ Partial Public Class Estados
         Get
             Dim res As Byte = 0
 
-            For Each obj In _miCiclo.Estados
-                Dim cEst As cEstado = CType(obj, cEstado)
+            For Each cEst As cEstado In _miCiclo.Estados
                 If cEst.Inicial Then res += CByte(1)
             Next
             Return res
@@ -840,9 +833,7 @@ Partial Public Class Estados
     Public Function PersistToXML(Optional ByVal bShowErrMesage As Boolean = True, Optional ByRef strErrMsg As String = "") As String
         Dim numIni As Byte = 0
         Dim numAis As Byte = 0
-        Dim cEst As cEstado
-        For Each obj In _miCiclo.Estados
-            cEst = CType(obj, cEstado)
+        For Each cEst As cEstado In _miCiclo.Estados
             If cEst.Inicial Then numIni += CByte(1)
             If cEst.Aislado Then numAis += CByte(1)
         Next

@@ -213,7 +213,7 @@ Namespace EstadosClases
         End Function
 
         Friend Sub ReordenarEstados()
-            Dim i, j As Integer
+            Dim i As Integer
             Dim estadosordenados As New Collection
             Dim estado As cEstado = Nothing
             Dim min As Byte
@@ -222,7 +222,7 @@ Namespace EstadosClases
             ' state in Estados is taken first. Min starts at 255, so only orders below 255 can be
             ' picked.
             Do While Estados.Count > 0
-                min = 255
+                min = Byte.MaxValue
                 For Each estadoaordenar As cEstado In Estados
                     If estadoaordenar.Order < min Then
                         estado = estadoaordenar
@@ -252,7 +252,6 @@ Namespace EstadosClases
             Dim i As Byte = 0
             Dim j As Byte = 0
             Dim k As Byte = 0
-            Dim l As Byte = 0
             ' The count goes into a Byte, so this check covers at most 255 states.
             Dim NumEstados As Byte = Estados.Count
             ' VB array bounds are upper indices, so this is (NumEstados+1) by (NumEstados+1).
@@ -392,14 +391,12 @@ Namespace EstadosClases
             Dim transicionxml As XmlNode
             Dim estado As cEstado
             Dim trans As cTransicion
-            Dim ejecutada As Boolean
             Dim textoejecuciones As String
             Dim i, j As Integer
             Dim fecha As Date
             Dim textoFecha As String
 
             Dim textotransicion As String
-            Dim destid As String
 
             Dim x As Integer
             Dim y As Integer
@@ -927,10 +924,8 @@ Finalizar:
 
 		Friend Sub ReposicionarEstados()
             Dim maxcol As Long
-            Dim lHeight As Long
 
             Dim numeroestados As Long
-            Dim estadoactual As Long
             Dim numerolinea As Long
             Dim numerocolumna As Long
 
@@ -938,7 +933,6 @@ Finalizar:
             ' width of 900 gives (800 \ 260) + 1 = 4 columns, and any width under 360 gives one
             ' column.
             maxcol = CLng(Me.Plano.Tapiz.VisibleClipBounds.Width - 100) \ 260 + 1 'Anchura de cada estado + Anchura de cada flecha
-            lHeight = CLng(Me.Plano.Tapiz.VisibleClipBounds.Height)
 
             numeroestados = 0
 
@@ -953,7 +947,7 @@ Finalizar:
                 ' Rows start at 1, so the first row is at y 165. With 4 columns, the sixth state
                 ' (index 5) is row 2, column 1, reversed to column 2, which puts it at x 570, y
                 ' 315.
-                estado.SetPos(CSng(50 + 260 * numerocolumna), CSng(15 + numerolinea * 150), True)
+                estado.SetPos(50 + 260 * numerocolumna, 15 + numerolinea * 150, True)
                 numeroestados = numeroestados + 1
             Next
             Call Dibujar()

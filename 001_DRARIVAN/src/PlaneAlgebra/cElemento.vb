@@ -208,7 +208,6 @@ Namespace PlaneAlgebra
 
             fuente.Dispose()
             formato.Dispose()
-            tamanio = Nothing
         End Sub
 
         Friend Overrides Property X() As Single
@@ -837,9 +836,7 @@ ErrorCalculo:
         End Function
 
         Friend Function DistanciaA(ByVal punto As cPunto) As Single
-            Dim distancia As Single
-            distancia = CSng(Math.Sqrt((Me.X - punto.X) ^ 2 + (Me.Y - punto.Y) ^ 2))
-            Return distancia
+            Return CSng(Math.Sqrt((Me.X - punto.X) ^ 2 + (Me.Y - punto.Y) ^ 2))
         End Function
 
         Friend Function DistanciaA(ByVal circulo As cCirculo) As Single
