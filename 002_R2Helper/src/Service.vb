@@ -19,7 +19,7 @@ Friend Class Service
                 _debugLog = CInt(Val(GetStringValue("Debug Log", "0")))
             End If
             ' Example: a stored level of 1 writes Simple entries and skips Detailed ones.
-            If _debugLog > 0 AndAlso CInt(debugLogDetail) <= _debugLog Then
+            If _debugLog > DebugLogLevel.None AndAlso debugLogDetail <= _debugLog Then
                 Dim path = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
                 path += "\R2Metro\log\"
                 Dim filePath As String = path & "trace-" & Date.Now.ToString("yyyy-MM-dd") & ".txt"
