@@ -82,7 +82,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R1_StartOpensTheFileInTheEditor()
+    Public Sub StartOpensTheFileInTheEditor()
         Using editing As New GenericProcess(_file, _editor, _file, "", False)
             Dim cancel As Boolean
             editing.Start(cancel)
@@ -96,7 +96,7 @@ Public Class GenericProcessTests
     <InlineData("missing.sh", "nota.txt", "nota.txt")>
     <InlineData("editor.sh", "missing.txt", "missing.txt")>
     <InlineData("editor.sh", "nota.txt", "")>
-    Public Sub R1_StartCancelsWhenTheEditorOrTheFileIsMissing(ByVal editor As String, ByVal file As String, ByVal arguments As String)
+    Public Sub StartCancelsWhenTheEditorOrTheFileIsMissing(ByVal editor As String, ByVal file As String, ByVal arguments As String)
         Dim inFolder = Function(name As String) If(name = "", "", Path.Combine(_folder, name))
         ' Without a known editor, the version information of dllInfo lets a missing editor be built.
         Using editing As New GenericProcess(inFolder(file), inFolder(editor), inFolder(arguments), GetType(GenericProcess).Assembly.Location, False)
@@ -109,7 +109,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R2_ActivateBringsBackTheRunningEditorElseReopensTheFile()
+    Public Sub ActivateBringsBackTheRunningEditorElseReopensTheFile()
         Using editing As New GenericProcess(_file, _editor, _file, "", False)
             editing.Start(False)
             Opened(1)
@@ -123,7 +123,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R2_StartActivatesOnceTheEditorHasExitedOrWasRunning()
+    Public Sub StartActivatesOnceTheEditorHasExitedOrWasRunning()
         DebugLog(1)
         Using editing As New GenericProcess(_file, _editor, _file, "", False)
             editing.Start(False)
@@ -141,7 +141,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R3_AKnownEditorNamesTheEditorElseTheVersionInformationDoes()
+    Public Sub AKnownEditorNamesTheEditorElseTheVersionInformationDoes()
         KnownEditor("/opt/otro/editor.sh")
         Using editing As New GenericProcess(_file, _editor, _file, "", False)
             Assert.Equal("Editor de notas", editing.Editor.FriendlyName)
@@ -160,7 +160,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R4_StartIsWrittenToTodaysTrace()
+    Public Sub StartIsWrittenToTodaysTrace()
         DebugLog(1)
         Using editing As New GenericProcess(_file, _editor, _file, "", False)
             editing.Start(False)
@@ -173,7 +173,7 @@ Public Class GenericProcessTests
     <InlineData("0", "")>
     <InlineData("1", "simple")>
     <InlineData("2", "simple,detailed,more")>
-    Public Sub R4_TheDebugLogLevelChoosesWhatIsWritten(ByVal level As String, ByVal written As String)
+    Public Sub TheDebugLogLevelChoosesWhatIsWritten(ByVal level As String, ByVal written As String)
         DebugLog(level)
         Service.WriteToFile("simple", "", Service.DebugLogLevel.Simple)
         Service.WriteToFile("detailed", "more", Service.DebugLogLevel.Detailed)
@@ -182,7 +182,7 @@ Public Class GenericProcessTests
     End Sub
 
     <Fact>
-    Public Sub R4_TheFirstWriteOfTheDayEmptiesTheLogFolder()
+    Public Sub TheFirstWriteOfTheDayEmptiesTheLogFolder()
         Directory.CreateDirectory(_logFolder)
         File.WriteAllText(Path.Combine(_logFolder, "trace-2000-01-01.txt"), "old")
         DebugLog(1)
