@@ -50,7 +50,7 @@ Partial Public Class Estados
     Public Event MoverPosicionEstado()
     Public Event ReordenarEstados()
 
-#Region ""
+#Region "Variables"
     Private _localization As Localization
     'Genera el objeto cCiclo Global, Imagen otra
     Dim _miCiclo As cCiclo
@@ -139,7 +139,7 @@ Partial Public Class Estados
             MyBase.BackgroundImage = Nothing
         End Set
     End Property
-#Region ""
+#Region "Edición"
     ''' <summary>
     ''' Permite indicar si se puede modificar el objeto cCiclo global
     ''' </summary>
